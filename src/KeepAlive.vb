@@ -11,6 +11,7 @@ Public Class KeepAlive
 
         ' In case you need to add custom code after the call to InitializeComponent
         InitializeComponent()
+        CreateDirectoryAndFile()
         WriteLog("INICIO DE SERVICIO KEEPALIVE")
         ' Create and set up the object
         oTimer = New Timers.Timer(600000)  ' Alle 10 Minuten
