@@ -82,8 +82,8 @@ Public Class KeepAlive
     End Sub
 
     Function post(ByVal address As String, ByVal mensaje As String, ByVal timeOut As Integer, ByVal encriptado As Boolean) As String
-        ' On any failure this is returned with " Error." appended, so post never throws to its
-        ' caller.
+        ' On any failure the error is logged and this is returned with " Error." appended, so post
+        ' never throws to its caller.
         Dim repString As String = "_NULL"
 
         Try
@@ -112,18 +112,19 @@ Public Class KeepAlive
 
             Dim _Stream As System.IO.Stream
             _Stream = myrequest.GetRequestStream()
-            _Stream.Write(_ByteData, 0, _ByteData.Length)
-            _Stream.Close()
+            Using _Stream
+                _Stream.Write(_ByteData, 0, _ByteData.Length)
+            End Using
 
-            Dim myresponse As System.Net.WebResponse = myrequest.GetResponse()
-            _Stream = myresponse.GetResponseStream()
-            Dim _Reader As New System.IO.StreamReader(_Stream)
-            repString = _Reader.ReadToEnd()
-            _Reader.Close()
-            _Stream.Close()
-            myresponse.Close()
+            Using myresponse As System.Net.WebResponse = myrequest.GetResponse()
+                _Stream = myresponse.GetResponseStream()
+                Using _Reader As New System.IO.StreamReader(_Stream)
+                    repString = _Reader.ReadToEnd()
+                End Using
+            End Using
             Return repString
         Catch ex As Exception
+            WriteLog("Error post: " & ex.ToString)
             Return repString & " Error."
         End Try
 
@@ -155,8 +156,9 @@ Public Class KeepAlive
     Private Function getUnixTimeNow() As Double
         ' Rebuilding from fields drops milliseconds; local time is used, so the count is offset
         ' from UTC by the machine's time zone.
-        Dim nb As DateTime = New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, _
-                                            DateTime.Now.Hour, DateTime.Now.Minute, DateTime.Now.Second)
+        Dim dNow As DateTime = DateTime.Now
+        Dim nb As DateTime = New DateTime(dNow.Year, dNow.Month, dNow.Day, _
+                                            dNow.Hour, dNow.Minute, dNow.Second)
         Dim na As DateTime = New DateTime(1970, 1, 1, 0, 0, 0, 0)
 
         Dim diff As TimeSpan = nb - na
