@@ -46,7 +46,7 @@ Public Class KeepAlive
     Private Sub oTimer_Elapsed()
         Dim LSD As Integer = getPing
         ' The upper bound always holds because getPing never exceeds 100 with six pings.
-        If LSD >= 30 And LSD <= 100 Then
+        If LSD >= MinPercentage And LSD <= MaxPercentage Then
             WriteData("1", LSD.ToString)
             SendData()
         End If
@@ -58,8 +58,8 @@ Public Class KeepAlive
         ' An exception ends the loop early; pings that already succeeded still count in the
         ' result.
         Try
-            For x = 1 To 6
-                If My.Computer.Network.Ping("www.yahoo.es", 1000) Then
+            For x = 1 To MaxPing
+                If My.Computer.Network.Ping(Url, 1000) Then
                     SUM += 1
                 End If
             Next
@@ -69,7 +69,7 @@ Public Class KeepAlive
 
         ' Rounds to a whole percent: 1 of 6 gives 17 and 2 of 6 gives 33, so at least two
         ' successful pings are needed to reach 30.
-        Return Convert.ToInt32((SUM * 100) / 6)
+        Return Convert.ToInt32((SUM * 100) / MaxPing)
     End Function
 
     Private Sub SendData()
@@ -180,8 +180,8 @@ Public Class KeepAlive
         End Try
 
         Try
-            If Not System.IO.File.Exists("c:\sonda\KeepAlive\BackupData.log") = True Then
-                System.IO.File.Create("c:\sonda\KeepAlive\BackupData.log")
+            If Not System.IO.File.Exists(PathArchive) = True Then
+                System.IO.File.Create(PathArchive)
             End If
         Catch ex As Exception
             WriteLog("Error Create File: " & ex.ToString)
@@ -191,7 +191,7 @@ Public Class KeepAlive
     Public Sub WriteLog(ByVal Messeger As String)
         ' Write Debug file
         Try
-            Dim strPath As String = "c:\sonda\LogKeepAlive.txt"
+            Dim strPath As String = PathLog
             Dim oDate As Date = Date.Now.TimeOfDay.ToString
             ' Append creates the file if missing, but c:\sonda must exist; otherwise the message
             ' only reaches the debugger output.
