@@ -44,10 +44,10 @@ Public Class KeepAlive
     ''' not immediately.
     ''' </summary>
     Private Sub oTimer_Elapsed()
-        Dim LSD As Integer = getPing
+        Dim Percentage As Integer = getPing
         ' The upper bound always holds because getPing never exceeds 100 with six pings.
-        If LSD >= MinPercentage And LSD <= MaxPercentage Then
-            WriteData("1", LSD.ToString)
+        If Percentage >= MinPercentage And Percentage <= MaxPercentage Then
+            WriteData("1", Percentage.ToString)
             SendData()
         End If
 
@@ -157,11 +157,11 @@ Public Class KeepAlive
         ' Rebuilding from fields drops milliseconds; local time is used, so the count is offset
         ' from UTC by the machine's time zone.
         Dim dNow As DateTime = DateTime.Now
-        Dim nb As DateTime = New DateTime(dNow.Year, dNow.Month, dNow.Day, _
+        Dim dNowSeconds As DateTime = New DateTime(dNow.Year, dNow.Month, dNow.Day, _
                                             dNow.Hour, dNow.Minute, dNow.Second)
-        Dim na As DateTime = New DateTime(1970, 1, 1, 0, 0, 0, 0)
+        Dim dEpoch As DateTime = New DateTime(1970, 1, 1, 0, 0, 0, 0)
 
-        Dim diff As TimeSpan = nb - na
+        Dim diff As TimeSpan = dNowSeconds - dEpoch
 
         Return diff.TotalSeconds
     End Function
