@@ -90,21 +90,14 @@ Public Class KeepAlive
 
 
             Dim myrequest As System.Net.WebRequest
-            Dim _String As String
 
             myrequest = System.Net.WebRequest.Create(address)
             myrequest.Method = "POST"
 
-            _String = mensaje
-
             Dim _Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
             Dim _ByteData() As Byte
 
-            If encriptado Then
-                _ByteData = _Encoding.UTF8.GetBytes(_String)
-            Else
-                _ByteData = _Encoding.UTF8.GetBytes(_String)
-            End If
+            _ByteData = _Encoding.GetBytes(mensaje)
 
             myrequest.Timeout = timeOut
             myrequest.ContentType = "application/x-www-form-urlencoded"
