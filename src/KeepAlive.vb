@@ -133,16 +133,12 @@ Public Class KeepAlive
 
     Public Sub WriteData(ByVal Available As String, ByVal Percentage As String)
         Try
-            Try
-                ' Values are concatenated as-is; the time is whole seconds prefixed with BSW.
-                DataSend = "mac=" + getMac() + "&unixTime=BSW" + getUnixTimeNow.ToString() + "&percentaje=" + Percentage.ToString
-                Thread.Sleep(1000)
-            Catch ex As Exception
-                WriteLog("Error WriteData: " & ex.ToString)
-                DataSend = ""
-            End Try
-        Finally
-            'Sub finish
+            ' Values are concatenated as-is; the time is whole seconds prefixed with BSW.
+            DataSend = "mac=" + getMac() + "&unixTime=BSW" + getUnixTimeNow.ToString() + "&percentaje=" + Percentage
+            Thread.Sleep(1000)
+        Catch ex As Exception
+            WriteLog("Error WriteData: " & ex.ToString)
+            DataSend = ""
         End Try
     End Sub
 
